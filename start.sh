@@ -26,7 +26,7 @@ http {
   server {
     listen 127.0.0.1:$PORT;
     root $SITE;
-    location / {
+    location /BelleviaMenuBuilder {
       fastcgi_pass unix:$RUN/mono.sock;
       include /etc/nginx/fastcgi_params;
       fastcgi_param PATH_INFO "";
