@@ -47,10 +47,15 @@ Public MustInherit Class BrowserTest
         Throw New InvalidOperationException("The trial notice showed every time.")
     End Sub
 
-    ''' <summary>Runs script that posts the page back, and waits for the page that answers it.</summary>
-    Protected Sub PostBack(ByVal script As String)
-        Driver.ExecuteScript("window.oldPage = true; " & script)
+    ''' <summary>Does what posts the page back, and waits for the page that answers it.</summary>
+    Protected Sub PostBack(ByVal action As Action)
+        Driver.ExecuteScript("window.oldPage = true;")
+        action()
         WaitFor(Function() CBool(Driver.ExecuteScript("return !window.oldPage && document.readyState == 'complete';")))
+    End Sub
+
+    Protected Sub PostBack(ByVal script As String)
+        PostBack(Sub() Driver.ExecuteScript(script))
     End Sub
 
     ''' <summary>Posts the page back again while the menu shows the trial notice.</summary>

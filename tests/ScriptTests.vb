@@ -66,9 +66,7 @@ Public Class ScriptTests
     Public Sub HotKeyRunsItsItem()
         For Each key As String In New String() {"x", Keys.F1}
             Open("HotKey.aspx")
-            Driver.ExecuteScript("window.oldPage = true;")
-            Call New Actions(Driver).SendKeys(key).Perform()
-            WaitFor(Function() CBool(Driver.ExecuteScript("return !window.oldPage && document.readyState == 'complete';")))
+            PostBack(Sub() Call New Actions(Driver).SendKeys(key).Perform())
             Assert.Equal(If(key = "x", "PostBackValue: Save & Exit", "PostBackValue: Help"), Driver.FindElement(By.Id("lblPostBackValue")).Text)
         Next
     End Sub

@@ -13,7 +13,7 @@ function NzJLwzbq(menuId, hideTimeout, showTimeout, openOnClick, clickCssClass, 
         overlay: overlay == 'true', showPath: showPath == 'true',
         sourceFrame: bmText(sourceFrame), targetFrame: bmText(targetFrame), cssFile: bmText(cssFile), divId: bmText(divId),
         offsetX: +targetFrameOffsetX || 0, offsetY: +targetFrameOffsetY || 0,
-        tabView: tabView == 'true', tabGroup: bmText(initiallyOpenTabGroupId),
+        tabView: tabView == 'true',
         isOpen: false, clicked: null, tab: null, hideTimer: null
     };
     if (m.context && document.addEventListener) {
