@@ -30,19 +30,17 @@ function m664AflK(targetFrame, cssFile, divId, menuId, layout, offsetX, offsetY)
         link.href = cssFile;
         (doc.getElementsByTagName('head')[0] || doc.body).appendChild(link);
     }
-    var holder = doc.createElement('div'), html = '', id;
+    var holder = doc.createElement('div'), html = '';
     holder.id = divId;
-    for (id in bm.groups) {
+    for (var id in bm.groups) {
         if (bm.groups[id].menu == menuId && id != menuId) {
             bm.groups[id].open = false;
             html += document.getElementById(id).outerHTML;
         }
     }
     holder.innerHTML = html;
+    for (var group = holder.firstChild; group; group = group.nextSibling) group.style.display = 'none';
     doc.body.appendChild(holder);
-    for (id in bm.groups) {
-        if (bm.groups[id].menu == menuId && id != menuId) doc.getElementById(id).style.display = 'none';
-    }
     var names = ['SeNQBeGv', 'KvFHSvXn', 'QclOzce8', 'GsBEOsUj'];
     for (var i = 0; i < names.length; i++) w[names[i]] = bmCallBack(w, m.sourceFrame, names[i]);
 }

@@ -120,11 +120,10 @@ function QclOzce8(groupId, direction) {
     clearInterval(g.scrollTimer);
     bmArrows(g, doc, arrow);
     g.scrollTimer = setInterval(function () {
-        var end = -Math.max(0, g.length - g.size);
-        g.pos = back ? Math.min(0, g.pos + g.increment) : Math.max(end, g.pos - g.increment);
+        g.pos = back ? Math.min(0, g.pos + g.increment) : Math.max(g.last, g.pos - g.increment);
         doc.getElementById(g.scroller).style[g.layout == 'v' ? 'top' : 'left'] = g.pos + 'px';
         bmArrows(g, doc, arrow);
-        if (g.pos == (back ? 0 : end)) clearInterval(g.scrollTimer);
+        if (g.pos == (back ? 0 : g.last)) clearInterval(g.scrollTimer);
     }, g.timeout);
 }
 
@@ -318,6 +317,7 @@ function bmLayoutScroll(g, doc, d) {
     var v = g.layout == 'v', across = v ? content.offsetWidth : content.offsetHeight;
     g.length = v ? content.offsetHeight : content.offsetWidth;
     g.size = parseInt(v ? pane.style.height : pane.style.width, 10) || g.length;
+    g.last = -Math.max(0, g.length - g.size);
     g.pos = 0;
     scroller.style.left = scroller.style.top = '0px';
     pane.style.overflow = 'hidden';
@@ -337,9 +337,8 @@ function bmLayoutScroll(g, doc, d) {
 
 // Each arrow shows its disabled image and class at its end of the content, else its own (or over) class.
 function bmArrows(g, doc, overArrow) {
-    var end = -Math.max(0, g.length - g.size);
     bmArrow(g, doc, g.begin, g.beginImageId, g.beginImage, g.beginImageDisabled, g.pos >= 0, overArrow);
-    bmArrow(g, doc, g.end, g.endImageId, g.endImage, g.endImageDisabled, g.pos <= end, overArrow);
+    bmArrow(g, doc, g.end, g.endImageId, g.endImage, g.endImageDisabled, g.pos <= g.last, overArrow);
 }
 
 function bmArrow(g, doc, arrowId, imageId, image, imageDisabled, disabled, overArrow) {
