@@ -1,10 +1,11 @@
 #!/bin/bash
-# Serves the site as the ASP.NET application /BelleviaMenuBuilder on 127.0.0.1:$PORT (8080 by
-# default) with mono-fastcgi-server4 behind nginx, in the foreground until Ctrl-C.
-# SITE names the folder served (001_MenuBuilder/src by default, built first).
+# Serves the site as the ASP.NET application $APP (/BelleviaMenuBuilder by default) on
+# 127.0.0.1:$PORT (8080 by default) with mono-fastcgi-server4 behind nginx, in the foreground
+# until Ctrl-C. SITE names the folder served (001_MenuBuilder/src by default, built first).
 set -e
 cd "$(dirname "$0")"
 PORT=${PORT:-8080}
+APP=${APP:-/BelleviaMenuBuilder}
 SITE=$(realpath "${SITE:-001_MenuBuilder/src}")
 dotnet build 001_MenuBuilder/src/MenuBuilder.vbproj -nologo -v q
 RUN=$(mktemp -d)
@@ -26,7 +27,7 @@ http {
   server {
     listen 127.0.0.1:$PORT;
     root $SITE;
-    location /BelleviaMenuBuilder {
+    location $APP {
       fastcgi_pass unix:$RUN/mono.sock;
       include /etc/nginx/fastcgi_params;
       fastcgi_param PATH_INFO "";
@@ -35,7 +36,7 @@ http {
   }
 }
 CONF
-fastcgi-mono-server4 --applications=/BelleviaMenuBuilder:"$SITE" --socket=unix --filename="$RUN/mono.sock" &
+fastcgi-mono-server4 --applications="$APP:$SITE" --socket=unix --filename="$RUN/mono.sock" &
 nginx -c "$RUN/nginx.conf" &
-echo "Serving http://127.0.0.1:$PORT/BelleviaMenuBuilder/ (Ctrl-C stops)"
+echo "Serving http://127.0.0.1:$PORT${APP%/}/ (Ctrl-C stops)"
 wait

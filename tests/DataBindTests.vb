@@ -20,7 +20,7 @@ Public Class DataBindTests
         Next
         item.Rows.Add("Home", "1", Nothing, "MenuRoot", "1", "Home", "Default.aspx")
         item.Rows.Add("Products", "1", "G1", "MenuRoot", "2", "Products", Nothing)
-        item.Rows.Add("Tools", "1", Nothing, "Products", "1", "Tools", "Tools.aspx")
+        item.Rows.Add("Tools", "1", Nothing, "Products", "1", "Tools", "Tools.aspx?a=1&b=2")
 
         Dim um As New UltimateMenu
         um.DataSource = data
@@ -35,7 +35,7 @@ Public Class DataBindTests
         Dim subGroup As Xml.XmlElement = CType(products.SelectSingleNode("Group"), Xml.XmlElement)
         Assert.Equal("SubGroup", subGroup.GetAttribute("GroupCssClass"))
         Assert.False(subGroup.HasAttribute("MenuID"))
-        Assert.Equal("Tools.aspx", CType(subGroup.SelectSingleNode("Item"), Xml.XmlElement).GetAttribute("URL"))
+        Assert.Equal("Tools.aspx?a=1&b=2", CType(subGroup.SelectSingleNode("Item"), Xml.XmlElement).GetAttribute("URL"))
         Assert.Equal(2, xml.SelectNodes("/Menu/Group/Item").Count)
     End Sub
 End Class

@@ -51,3 +51,19 @@ Public Class RuleTests
         Assert.DoesNotContain("NzJLwzbq(", html)
     End Sub
 End Class
+
+Public Class RootSiteTests
+    Implements IClassFixture(Of RootSiteFixture)
+    Private ReadOnly _site As RootSiteFixture
+
+    Public Sub New(ByVal site As RootSiteFixture)
+        _site = site
+    End Sub
+
+    <Fact>
+    Public Sub TildePathsStartAtSiteRoot()
+        Dim html As String = _site.Fetch("TildePaths.aspx")
+        Assert.Contains("SRC=""/Scripts/BelleviaMenuScriptLoader.js""", html)
+        Assert.Contains("href=""/BelleviaMenuStyles.css""", html)
+    End Sub
+End Class

@@ -35,10 +35,11 @@ Public Class ScriptPageTests
 
     <Fact>
     Public Sub TabViewKeepsCurrentTabOpen()
+        Assert.Contains("'true','umTVG2');", Site.Fetch("TabView.aspx?tab=shop"))
         Open("TabView.aspx?tab=shop")
         WaitFor(Function() Shown("umTVG2"))
-        Near(Box("umTVI2")(3), Box("umTVG2")(1))
-        Hover("umTVI1")
+        Near(Box("umTVI3")(3), Box("umTVG2")(1))
+        Hover("umTVI2")
         Threading.Thread.Sleep(800)
         Assert.False(Shown("umTVG1"))
         Hover("umTVG2I1")

@@ -25,17 +25,18 @@ Public Class SiteFixture
         Me.New(Path.Combine(RepoRoot, "001_MenuBuilder", "src"))
     End Sub
 
-    Protected Sub New(ByVal site As String)
+    Protected Sub New(ByVal site As String, Optional ByVal app As String = "/BelleviaMenuBuilder")
         Me.Site = site
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        BaseUrl = "http://127.0.0.1:" & port & "/BelleviaMenuBuilder/"
+        BaseUrl = "http://127.0.0.1:" & port & app.TrimEnd("/"c) & "/"
         Dim info As New ProcessStartInfo("bash", Path.Combine(RepoRoot, "start.sh"))
         info.UseShellExecute = False
         info.EnvironmentVariables("PORT") = port.ToString
         info.EnvironmentVariables("SITE") = site
+        info.EnvironmentVariables("APP") = app
         _server = Process.Start(info)
         Dim deadline As DateTime = DateTime.Now.AddMinutes(2)
         Do
@@ -110,6 +111,10 @@ Public Class TempSiteFixture
         MyBase.New(CopySite())
     End Sub
 
+    Protected Sub New(ByVal app As String)
+        MyBase.New(CopySite(), app)
+    End Sub
+
     Private Shared Function CopySite() As String
         Dim target As String = Path.Combine(Path.GetTempPath(), "BelleviaSite" & Guid.NewGuid().ToString("N"))
         Process.Start("cp", "-r """ & Path.Combine(RepoRoot, "001_MenuBuilder", "src") & """ """ & target & """").WaitForExit()
@@ -123,6 +128,15 @@ Public Class TempSiteFixture
     Public Overrides Sub Dispose()
         MyBase.Dispose()
         Directory.Delete(Site, True)
+    End Sub
+End Class
+
+''' <summary>The temporary copy served as the application at the site's root.</summary>
+Public Class RootSiteFixture
+    Inherits TempSiteFixture
+
+    Public Sub New()
+        MyBase.New("/")
     End Sub
 End Class
 

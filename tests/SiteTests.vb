@@ -78,5 +78,8 @@ Public Class SiteTests
         Dim submenu As String = _site.Fetch("MouseOver.aspx?umMOB=More", userAgent:=CurrentBrowser)
         Assert.Contains("<a href='/BelleviaMenuBuilder/MouseOver.aspx?umMOB=Products'>Back</a>", submenu)
         Assert.Contains("href='/BelleviaMenuBuilder/MouseOver.aspx?umMOB=Trees'>", submenu)
+        Dim pathInfo As String = _site.Fetch("MouseOver.aspx/O'Brien?umMOB=More", userAgent:=CurrentBrowser)
+        Assert.Contains("<a href='/BelleviaMenuBuilder/MouseOver.aspx/O&#39;Brien?umMOB=Products'>Back</a>", pathInfo)
+        Assert.Contains("href='/BelleviaMenuBuilder/MouseOver.aspx/O&#39;Brien?umMOB=Trees'>", pathInfo)
     End Sub
 End Class

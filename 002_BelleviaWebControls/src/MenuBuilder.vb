@@ -36,6 +36,7 @@ Partial Public Class MenuBuilder
     ''' Width and Height are the outer form size, not ClientSize.
     ''' </summary>
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
+        MyBase.OnResize(e)
         wb.Width = Me.Width - 8
         wb.Height = Me.Height - 28
 

@@ -123,6 +123,7 @@ Public Class UltimateMenu
 
     Public Overrides Sub DataBind()
         'generating the XML source file for the menu content dynamically
+        MyBase.DataBind()
 
         If _dataSource Is Nothing And DatabaseConnStr <> "" And DatabaseMenuID <> "" Then
             'Get the datasource from the database if no DataSource was set manually
@@ -149,7 +150,7 @@ Public Class UltimateMenu
             tblGroup = _dataSource.Tables("BelleviaMenuGroup")
             tblItem = _dataSource.Tables("BelleviaMenuItem")
 
-            If tblMenu Is Nothing Then Exit Sub
+            If tblMenu Is Nothing OrElse tblMenu.Rows.Count = 0 Then Exit Sub
 
             rowMenu = tblMenu.Rows(0)
 
@@ -182,7 +183,7 @@ Public Class UltimateMenu
                     End If
                 End If
 
-                If ColValue <> "" Then sbMenu.Append(ColName & "=""" & ColValue & """ ")
+                If ColValue <> "" Then sbMenu.Append(ColName & "=""" & System.Security.SecurityElement.Escape(ColValue) & """ ")
 
             Next
 
@@ -231,7 +232,7 @@ Public Class UltimateMenu
                             End If
                         End If
 
-                        If ColValue <> "" Then sbMenu.Append(ColName & "=""" & ColValue & """ ")
+                        If ColValue <> "" Then sbMenu.Append(ColName & "=""" & System.Security.SecurityElement.Escape(ColValue) & """ ")
                     Next
                 End If
             End If
@@ -255,7 +256,7 @@ Public Class UltimateMenu
                         End If
                     End If
 
-                    If ColValue <> "" Then sbMenu.Append(ColName & "=""" & ColValue & """ ")
+                    If ColValue <> "" Then sbMenu.Append(ColName & "=""" & System.Security.SecurityElement.Escape(ColValue) & """ ")
                 Next
 
                 sbMenu.Append(">")
@@ -775,7 +776,7 @@ Public Class UltimateMenu
         If errFlag Then 'error during initialization of properties
             Dim strControlStyle As String
             strControlStyle = CreateTopmenuStyle()
-            strControlStyle = strControlStyle & " color:red;font-family=Verdana;font-size=11px;"
+            strControlStyle = strControlStyle & " color:red;font-family:Verdana;font-size:11px;"
             outStr.Append("<DIV style='" & strControlStyle & "'>")
             outStr.Append(errMsg)
             outStr.Append("</DIV>")
@@ -998,7 +999,7 @@ Public Class UltimateMenu
 
         If _menuScriptPath <> "" Then 'not set. it is okay.
             If _menuScriptPath.StartsWith("~") Then
-                _menuScriptPath = _menuScriptPath.Replace("~", Page.Request.ApplicationPath)
+                _menuScriptPath = _menuScriptPath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
             End If
             If Not _menuScriptPath.EndsWith("/") Then
                 _menuScriptPath = _menuScriptPath & "/"
@@ -1013,7 +1014,7 @@ Public Class UltimateMenu
 
         If _menuImagePath <> "" Then 'not set. it is okay.
             If _menuImagePath.StartsWith("~") Then
-                _menuImagePath = _menuImagePath.Replace("~", Page.Request.ApplicationPath)
+                _menuImagePath = _menuImagePath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
             End If
             If Not _menuImagePath.EndsWith("/") Then
                 _menuImagePath = _menuImagePath & "/"
@@ -1028,7 +1029,7 @@ Public Class UltimateMenu
 
         If _menuCssFile <> "" _
                             AndAlso _menuCssFile.StartsWith("~") Then
-            _menuCssFile = _menuCssFile.Replace("~", Page.Request.ApplicationPath)
+            _menuCssFile = _menuCssFile.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
         End If
 
         If BaseURL = "" Then
@@ -1286,7 +1287,7 @@ Public Class UltimateMenu
         Dim itemCount As Integer = childNodes.Count
         Dim itemNode As XmlNode
         Dim itemId As String
-        Dim i As Integer
+        Dim i, groupCount As Integer
 
         For i = 0 To itemCount - 1
             itemNode = childNodes(i)
@@ -1294,9 +1295,13 @@ Public Class UltimateMenu
             If itemId = _curPageItemId OrElse CheckItemOnPath(itemId) Then
                 _initiallyOpenTabItemId = Me.ID & "I" & i + 1
                 If itemNode.HasChildNodes Then
-                    tabgroupId = Me.ID & "G" & i + 1
+                    tabgroupId = Me.ID & "G" & groupCount + 1
                 End If
                 Exit For
+            End If
+            'groups are numbered over the items that get a submenu
+            If GetItemProperty("Visible", itemNode) <> "False" And GetItemProperty("Enabled", itemNode) <> "False" And ItemAllowed(itemNode) AndAlso itemNode.HasChildNodes Then
+                groupCount = groupCount + 1
             End If
         Next i
 
@@ -1390,7 +1395,7 @@ Public Class UltimateMenu
                             End If
                         End If
 
-                        outStr.Append("<TD id=" & itemId & """><IMG src='" & separatorImage & "' width=" & separatorWidth & " height=" & separatorHeight & itemSeparatorCssClass & "></TD>" & Environment.NewLine)
+                        outStr.Append("<TD id=" & itemId & "><IMG src='" & separatorImage & "' width=" & separatorWidth & " height=" & separatorHeight & itemSeparatorCssClass & "></TD>" & Environment.NewLine)
 
                     Else 'layout can only be vertical or horizontal
 
@@ -1407,7 +1412,7 @@ Public Class UltimateMenu
                         End If
 
                         outStr.Append("<TR>")
-                        outStr.Append("<TD colspan=3 id=" & itemId & """><IMG src='" & separatorImage & "' width=" & separatorWidth & " height=" & separatorHeight & itemSeparatorCssClass & "></TD>" & Environment.NewLine)
+                        outStr.Append("<TD colspan=3 id=" & itemId & "><IMG src='" & separatorImage & "' width=" & separatorWidth & " height=" & separatorHeight & itemSeparatorCssClass & "></TD>" & Environment.NewLine)
                         outStr.Append("</TR>")
                     End If
 
@@ -1439,7 +1444,7 @@ Public Class UltimateMenu
 
                         itemId = GetItemProperty("ID", itemNode)
                         If itemNode.HasChildNodes And _menuTargetFrame <> "" Then 'it is a Sub Menu and/or we need to open the Target Frame
-                            pageURL = Page.Request.Url.AbsolutePath
+                            pageURL = HttpUtility.HtmlAttributeEncode(Page.Request.Url.AbsolutePath)
                             itemURL = pageURL & "?" & Me.ID & "B=" & itemId
                             target = ""
                         Else
@@ -1459,7 +1464,7 @@ Public Class UltimateMenu
                                     End If
                                 End If
                             Else
-                                pageURL = Page.Request.Url.AbsolutePath
+                                pageURL = HttpUtility.HtmlAttributeEncode(Page.Request.Url.AbsolutePath)
                                 itemURL = pageURL & "?" & Me.ID & "B=" & itemId
                             End If
 
@@ -1490,7 +1495,7 @@ Public Class UltimateMenu
                     If topLevel = "" And i = 0 Then 'only for sub-sub menus (back link)
 
                         Dim parentItemNode As XmlNode = itemNode.ParentNode.ParentNode.ParentNode.ParentNode
-                        Dim parentGroupId As String = Page.Request.Url.AbsolutePath
+                        Dim parentGroupId As String = HttpUtility.HtmlAttributeEncode(Page.Request.Url.AbsolutePath)
                         Dim backItemURL As String
 
                         If parentItemNode.Name = "Menu" Then
@@ -2611,7 +2616,7 @@ Public Class UltimateMenu
                 Or prefix = "https:/" Or prefix.StartsWith("/") Or _
                 itemPath.IndexOf("\") > -1) Then
                 If prefix.StartsWith("~") Then
-                    itemPath = itemPath.Replace("~", Page.Request.ApplicationPath)
+                    itemPath = itemPath.Replace("~", Page.Request.ApplicationPath.TrimEnd("/"c))
                 ElseIf basePath <> "" Then
                     itemPath = basePath & itemPath
                 End If
