@@ -1,6 +1,6 @@
 ''' <summary>
-''' Keeps ddl next to umOL. Page_Load gives the list one item so it renders with content for the
-''' overlay page.
+''' Keeps ddl next to umOL. Page_Load gives the list one item on first load (view state keeps it on
+''' postbacks) so it renders with content for the overlay page.
 ''' </summary>
 Public Class Overlay
     Inherits System.Web.UI.Page
@@ -23,7 +23,9 @@ Public Class Overlay
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ddl.Items.Add("Select Box Item")
+        If Not Page.IsPostBack Then
+            ddl.Items.Add("Select Box Item")
+        End If
     End Sub
 
 End Class
