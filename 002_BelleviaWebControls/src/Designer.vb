@@ -41,7 +41,7 @@ Public Class UltimateMenuDesigner
         Dim prop As PropertyDescriptor
         Dim MenuSource, DatabaseConnStr, DatabaseMenuID As String
         Try
-            uc = CType(CType(Me, IDesigner).Component, UltimateMenu)
+            uc = CType(Me.Component, UltimateMenu)
 
             'construct the code behind class name
             Dim MyApp As EnvDTE.DTE = CType(Marshal.GetActiveObject("VisualStudio.DTE"), EnvDTE.DTE)
@@ -75,7 +75,7 @@ Public Class UltimateMenuDesigner
                     MenuSource = ProjectFullName.Substring(0, MyLast) & MenuSource
                 Else 'try to solve relative to current aspx page
                     MenuSource = MenuSource.Replace("/", "\")
-                    MenuSource = CType(MyApp, _DTE).ActiveDocument.Path & MenuSource
+                    MenuSource = MyApp.ActiveDocument.Path & MenuSource
                 End If
             End If
 
@@ -148,20 +148,20 @@ Public Class UltimateMenuDesigner
     ''' </summary>
     Private Function GetCurrentAbsPath(ByVal DTE As EnvDTE.DTE) As String
         Dim intSlash As Integer
-        Dim i As Integer
-        Dim strPath1, strPath2, absolutePath As String
+        Dim intCommonSlash As Integer
+        Dim documentPath, urlPath, commonPath As String
 
-        Dim relativePath As String = Me.GetProjectFullName(DTE)
-        intSlash = relativePath.LastIndexOf("\")
+        Dim projectFullName As String = Me.GetProjectFullName(DTE)
+        intSlash = projectFullName.LastIndexOf("\")
 
         ' The project path needs at least two backslashes, or this search throws.
-        i = relativePath.LastIndexOf("\", intSlash - 1)
-        absolutePath = relativePath.Substring(0, i)
-        strPath1 = CType(DTE, _DTE).ActiveDocument.Path
-        strPath2 = strPath1.Substring(absolutePath.Length)
+        intCommonSlash = projectFullName.LastIndexOf("\", intSlash - 1)
+        commonPath = projectFullName.Substring(0, intCommonSlash)
+        documentPath = DTE.ActiveDocument.Path
+        urlPath = documentPath.Substring(commonPath.Length)
         ' convert windows style path to url style path. 
-        strPath2 = strPath2.Replace("\", "/")
-        Return strPath2
+        urlPath = urlPath.Replace("\", "/")
+        Return urlPath
     End Function
 
     ''' <summary>
@@ -170,11 +170,11 @@ Public Class UltimateMenuDesigner
     ''' project's name is returned.
     ''' </summary>
     Private Function GetProjectFullName(ByVal DTE As EnvDTE.DTE) As String
-        Dim CurrentDocumentPath As String = CType(DTE, _DTE).ActiveDocument.Path
+        Dim CurrentDocumentPath As String = DTE.ActiveDocument.Path
         Dim AProjects As Projects
         Dim Project As Project
         Dim ProjectFullName As String
-        AProjects = CType(DTE, _DTE).Solution.Projects
+        AProjects = DTE.Solution.Projects
         For Each Project In AProjects
             ProjectFullName = Project.FullName
             Dim intCurrSlash As Integer = ProjectFullName.LastIndexOf("\")
@@ -194,10 +194,9 @@ Public Class UltimateMenuDesigner
     ''' a dot throws.
     ''' </summary>
     Private Function GetDocumentName(ByVal DTE As EnvDTE.DTE) As String
-        Dim MyDocName As String = CType(DTE, _DTE).ActiveDocument.Name
+        Dim MyDocName As String = DTE.ActiveDocument.Name
         Dim MyCodeDot As Integer = MyDocName.IndexOf(".")
-        Dim MyDocNameWithoutExt As String = MyDocName.Substring(0, MyCodeDot)
-        Return MyDocNameWithoutExt
+        Return MyDocName.Substring(0, MyCodeDot)
     End Function
 
 End Class
