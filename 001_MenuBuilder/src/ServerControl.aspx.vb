@@ -57,7 +57,6 @@ Public Class ServerControl
     ''' display.
     ''' </summary>
     Sub GetOptionalCourse(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim tbIN As String = (CType(sender, TextBox)).Text
         lblSelection.Text = "Optional is set to " & Server.HtmlEncode((CType(sender, TextBox)).Text) & "."
     End Sub
 
