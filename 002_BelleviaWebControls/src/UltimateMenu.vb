@@ -167,7 +167,7 @@ Public Class UltimateMenu
             Catch
             End Try
 
-            sbMenu.Append("<" & "Menu ")
+            sbMenu.Append("<Menu ")
 
             For Each col In tblMenu.Columns
 
@@ -191,7 +191,7 @@ Public Class UltimateMenu
 
             CreateItemXML("MenuRoot", "", sbMenu)
 
-            sbMenu.Append("</" & "Menu" & ">")
+            sbMenu.Append("</Menu>")
 
             Me.MenuSourceXml = sbMenu.ToString 'temp XML is now available to render
         End If
@@ -275,7 +275,7 @@ Public Class UltimateMenu
 
                 CreateItemXML(ItemID, ChildGroupId, sbMenu)
 
-                sbMenu.Append("</" & "Item" & ">")
+                sbMenu.Append("</Item>")
 
             Next
 
@@ -1277,7 +1277,7 @@ Public Class UltimateMenu
                 FindCurrentPageItemId(groupNode)
                 If _curPageItemId <> "" Then
                     Dim groupXml As New XmlDocument
-                    groupXml.LoadXml("<" & "Menu" & ">" & groupNode.OuterXml & "</" & "Menu" & ">")
+                    groupXml.LoadXml("<Menu>" & groupNode.OuterXml & "</Menu>")
                     FindNavigationPathToHighlight(groupXml)
                 End If
             End If
