@@ -201,7 +201,7 @@ Public Class UltimateMenu
     Private Sub CreateItemXML(ByVal parentItemId As String, ByVal parentGroupId As String, ByRef sbMenu As StringBuilder)
         'Recursive sub to create the XML for each menu item and group
         Dim ColName, ColValue, ItemID As String
-        Dim ChildItemId, ChildGroupId As String
+        Dim ChildGroupId As String
         Dim col As DataColumn
         Dim selGroup(), selItem() As DataRow
 
@@ -1614,12 +1614,11 @@ Public Class UltimateMenu
 
         'Creates a group other than the Topmenu Group
 
-        Dim layout, filter, transition, scroll As String
+        Dim layout, filter, scroll As String
 
         layout = GetGroupProperty("Layout", groupNode).ToLower
         scroll = GetGroupProperty("Scrolling", groupNode)
         filter = GetGroupProperty("Filter", groupNode)
-        transition = GetGroupProperty("Transition", groupNode)
 
         CreateItems(output, groupNode, groupId, "", layout, filter, scroll)
 
@@ -1795,14 +1794,9 @@ Public Class UltimateMenu
             Dim groupStyle As String = "z-index:1000;position:absolute;display:none;"
             GroupCssClass = GetGroupProperty("GroupCssClass", groupNode)
             If GroupCssClass = "" Then GroupCssClass = _menuDefaultGroupCssClass
-            Dim strSH, strGroupId_S, strGroupId_AB As String
             Dim dimValue, autoScroll, scrollSize As String
 
             If scroll = "True" Then
-
-                strSH = layout
-                strGroupId_S = groupId & "S"
-                strGroupId_AB = groupId & "AB"
 
                 outStr.Append("<DIV id=" & groupId & " class=" & GroupCssClass & " style='" & groupStyle & "overflow:hidden;'>")
                 CreateScrollArrow(groupNode, groupId, layout, "Begin")
@@ -1828,10 +1822,6 @@ Public Class UltimateMenu
                 outStr.Append("<DIV id=" & groupId & "S style='position:absolute;left:0;top:0;'>")
 
             Else
-                strSH = ""
-                strGroupId_S = ""
-                strGroupId_AB = ""
-
                 arrStr.Append("d6zbm6r4('" & groupId & "','" & Me.ID & "','" & h_or_v & "');") 'set groupId's layout to array
 
                 outStr.Append("<DIV id=" & groupId & " class=" & GroupCssClass & " style='" & groupStyle & "'>")
@@ -2361,7 +2351,7 @@ Public Class UltimateMenu
         Return strCellStyle
     End Function
 
-    Private Function CreateScrollArrow(ByRef groupNode As XmlNode, ByVal groupId As String, ByVal layout As String, ByVal arrowType As String) As StringBuilder
+    Private Sub CreateScrollArrow(ByRef groupNode As XmlNode, ByVal groupId As String, ByVal layout As String, ByVal arrowType As String)
         Dim strGroupId_arrId As String
 
         Dim scrollArrow_A_o, scrollArrow_A_f, scrollArrow_B_o, scrollArrow_B_f, scrollArrowType, scrollArrowType2, dimStyle As String
@@ -2388,7 +2378,6 @@ Public Class UltimateMenu
 
         Dim arrScrollCssClass_Disabled, arrScrollCssClass, arrScrollOverCssClass, arrScrollDisabledCssClass, arrowId, arrowImage As String
         If arrowType = "Begin" Then
-            scrollArrowType = scrollArrowType
             strGroupId_arrId = groupId & "AB"
             arrowId = groupId & "BI"
             arrowImage = scrollArrow_A_o
@@ -2438,7 +2427,7 @@ Public Class UltimateMenu
         outStr.Append("<IMG border=0 id=" & arrowId & " src='" & arrowImage & "'></TD>" & Environment.NewLine)
         outStr.Append("</TR></TABLE></DIV>")
 
-    End Function
+    End Sub
 
     Private Sub SetIconProperties(ByRef iconId As String, ByRef icon As String, ByRef iconOver As String)
         If iconId = "" Then
