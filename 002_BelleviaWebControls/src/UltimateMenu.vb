@@ -747,21 +747,21 @@ Public Class UltimateMenu
 
                                 CreateMenuStyleForDLB()
 
-                                Dim groupId As String = Page.Request.QueryString(Me.ID & "B")
-                                Dim groupNode As XmlNode = Nothing
-                                If groupId <> "" Then
-                                    groupNode = FindItemNodeById(MenuXml, groupId)
+                                Dim itemId As String = Page.Request.QueryString(Me.ID & "B")
+                                Dim itemNode As XmlNode = Nothing
+                                If itemId <> "" Then
+                                    itemNode = FindItemNodeById(MenuXml, itemId)
                                 End If
-                                If groupNode Is Nothing Then
+                                If itemNode Is Nothing Then
                                     CreateMenuForDLB(output, MenuNode.FirstChild, Me.ID, "true")
                                 Else
-                                    If groupNode.HasChildNodes Then
-                                        CreateMenuForDLB(output, groupNode.FirstChild, Me.ID, "")
+                                    If itemNode.HasChildNodes Then
+                                        CreateMenuForDLB(output, itemNode.FirstChild, Me.ID, "")
                                     Else
-                                        If groupNode.ParentNode.ParentNode.Name = "Menu" Then
-                                            CreateMenuForDLB(output, groupNode.ParentNode, Me.ID, "true")
+                                        If itemNode.ParentNode.ParentNode.Name = "Menu" Then
+                                            CreateMenuForDLB(output, itemNode.ParentNode, Me.ID, "true")
                                         Else
-                                            CreateMenuForDLB(output, groupNode.ParentNode, Me.ID, "")
+                                            CreateMenuForDLB(output, itemNode.ParentNode, Me.ID, "")
                                         End If
                                     End If
                                 End If
@@ -1495,11 +1495,11 @@ Public Class UltimateMenu
                     If topLevel = "" And i = 0 Then 'only for sub-sub menus (back link)
 
                         Dim parentItemNode As XmlNode = itemNode.ParentNode.ParentNode.ParentNode.ParentNode
-                        Dim parentGroupId As String = HttpUtility.HtmlAttributeEncode(Page.Request.Url.AbsolutePath)
+                        Dim currentPageURL As String = HttpUtility.HtmlAttributeEncode(Page.Request.Url.AbsolutePath)
                         Dim backItemURL As String
 
                         If parentItemNode.Name = "Menu" Then
-                            backItemURL = parentGroupId
+                            backItemURL = currentPageURL
                         Else
                             backItemURL = GetItemProperty("URL", parentItemNode)
                             Dim backItemId As String = GetItemProperty("ID", parentItemNode)
@@ -1511,7 +1511,7 @@ Public Class UltimateMenu
                                 End If
                                 backItemURL = AddBasePathToItemPath(backItemURL, _menuBaseURL)
                             Else
-                                backItemURL = parentGroupId & "?" & Me.ID & "B=" & backItemId
+                                backItemURL = currentPageURL & "?" & Me.ID & "B=" & backItemId
                             End If
                         End If
 
@@ -2250,7 +2250,7 @@ Public Class UltimateMenu
         Dim filter, filterStyle, transition, transitionStyle As String
         Dim childNodes As XmlNodeList = groupNode.ChildNodes
         Dim itemCount As Integer = childNodes.Count
-        Dim itemId As String
+        Dim groupId As String
         Dim itemVisible, itemEnabled As String
         Dim opacity, rotation, dropShadowColor, dropShadowOffsetX, dropShadowOffsetY As String
         Dim gradientType, gradientStartColor, gradientEndColor, shadowDirection, shadowColor, shadowStrength As String
@@ -2264,7 +2264,7 @@ Public Class UltimateMenu
             itemEnabled = GetItemProperty("Enabled", itemNode)
             If itemVisible <> "False" And itemEnabled <> "False" And ItemAllowed(itemNode) AndAlso itemNode.HasChildNodes Then
                 _groupCount = _groupCount + 1
-                itemId = Me.ID & "G" & _groupCount
+                groupId = Me.ID & "G" & _groupCount
                 subGroupNode = itemNode.FirstChild
 
                 filter = GetGroupProperty("Filter", subGroupNode)
@@ -2322,7 +2322,7 @@ Public Class UltimateMenu
                 End Select
 
                 If filterStyle <> "" Or transitionStyle <> "" Then
-                    filterTransitionScript.Append("document.all." & itemId & ".style.filter=""" & filterStyle & transitionStyle & """;" & Environment.NewLine)
+                    filterTransitionScript.Append("document.all." & groupId & ".style.filter=""" & filterStyle & transitionStyle & """;" & Environment.NewLine)
                 End If
             End If
         Next i
@@ -2352,44 +2352,44 @@ Public Class UltimateMenu
     End Function
 
     Private Sub CreateScrollArrow(ByRef groupNode As XmlNode, ByVal groupId As String, ByVal layout As String, ByVal arrowType As String)
-        Dim strGroupId_arrId As String
+        Dim arrowDivId As String
 
-        Dim scrollArrow_A_o, scrollArrow_A_f, scrollArrow_B_o, scrollArrow_B_f, scrollArrowType, scrollArrowType2, dimStyle As String
+        Dim beginArrowImage, beginArrowImageDisabled, endArrowImage, endArrowImageDisabled, scrollDirection, endScrollDirection, dimStyle As String
         Dim dimProperty As String
         If layout = "vertical" Then
             dimProperty = "v"
-            scrollArrowType = "u"
-            scrollArrow_A_o = _menuImagePath & "ScrollUp.gif"
-            scrollArrow_A_f = _menuImagePath & "ScrollUpDisabled.gif"
-            scrollArrowType2 = "d"
-            scrollArrow_B_o = _menuImagePath & "ScrollDown.gif"
-            scrollArrow_B_f = _menuImagePath & "ScrollDownDisabled.gif"
+            scrollDirection = "u"
+            beginArrowImage = _menuImagePath & "ScrollUp.gif"
+            beginArrowImageDisabled = _menuImagePath & "ScrollUpDisabled.gif"
+            endScrollDirection = "d"
+            endArrowImage = _menuImagePath & "ScrollDown.gif"
+            endArrowImageDisabled = _menuImagePath & "ScrollDownDisabled.gif"
             dimStyle = "height:20px"
         Else
             dimProperty = "h"
-            scrollArrowType = "l"
-            scrollArrow_A_o = _menuImagePath & "ScrollLeft.gif"
-            scrollArrow_A_f = _menuImagePath & "ScrollLeftDisabled.gif"
-            scrollArrowType2 = "r"
-            scrollArrow_B_o = _menuImagePath & "ScrollRight.gif"
-            scrollArrow_B_f = _menuImagePath & "ScrollRightDisabled.gif"
+            scrollDirection = "l"
+            beginArrowImage = _menuImagePath & "ScrollLeft.gif"
+            beginArrowImageDisabled = _menuImagePath & "ScrollLeftDisabled.gif"
+            endScrollDirection = "r"
+            endArrowImage = _menuImagePath & "ScrollRight.gif"
+            endArrowImageDisabled = _menuImagePath & "ScrollRightDisabled.gif"
             dimStyle = "width:20px"
         End If
 
-        Dim arrScrollCssClass_Disabled, arrScrollCssClass, arrScrollOverCssClass, arrScrollDisabledCssClass, arrowId, arrowImage As String
+        Dim arrowCssClass, arrScrollCssClass, arrScrollOverCssClass, arrScrollDisabledCssClass, arrowId, arrowImage As String
         If arrowType = "Begin" Then
-            strGroupId_arrId = groupId & "AB"
+            arrowDivId = groupId & "AB"
             arrowId = groupId & "BI"
-            arrowImage = scrollArrow_A_o
-            arrScrollCssClass_Disabled = GetGroupProperty("DisabledScrollArrowCssClass", groupNode)
-            If arrScrollCssClass_Disabled = "" Then arrScrollCssClass_Disabled = _menuDefaultDisabledScrollArrowCssClass
+            arrowImage = beginArrowImage
+            arrowCssClass = GetGroupProperty("DisabledScrollArrowCssClass", groupNode)
+            If arrowCssClass = "" Then arrowCssClass = _menuDefaultDisabledScrollArrowCssClass
         Else
-            scrollArrowType = scrollArrowType2
-            strGroupId_arrId = groupId & "AE"
+            scrollDirection = endScrollDirection
+            arrowDivId = groupId & "AE"
             arrowId = groupId & "EI"
-            arrowImage = scrollArrow_B_o
-            arrScrollCssClass_Disabled = GetGroupProperty("ScrollArrowCssClass", groupNode)
-            If arrScrollCssClass_Disabled = "" Then arrScrollCssClass_Disabled = _menuDefaultScrollArrowCssClass
+            arrowImage = endArrowImage
+            arrowCssClass = GetGroupProperty("ScrollArrowCssClass", groupNode)
+            If arrowCssClass = "" Then arrowCssClass = _menuDefaultScrollArrowCssClass
         End If
 
         arrScrollCssClass = GetGroupProperty("ScrollArrowCssClass", groupNode)
@@ -2399,19 +2399,12 @@ Public Class UltimateMenu
         arrScrollDisabledCssClass = GetGroupProperty("DisabledScrollArrowCssClass", groupNode)
         If arrScrollDisabledCssClass = "" Then arrScrollDisabledCssClass = _menuDefaultDisabledScrollArrowCssClass
 
-        Dim target As String
-        If Page.ID <> "BelleviaMenuBuilder" Then
-            target = _menuSourceFrame
-        Else
-            target = ""
-        End If
-
         If arrowType = "Begin" Then
 
             arrStr.Append("d6zbm6r4('" & groupId & "','" & Me.ID & "','" & dimProperty & "','")
             arrStr.Append(dimProperty & "','" & groupId & "P','" & groupId & "AB','" & groupId & "AE','" & groupId & "S','")
-            arrStr.Append(groupId & "BI','" & scrollArrow_A_o & "','" & scrollArrow_A_f & "','")
-            arrStr.Append(groupId & "EI','" & scrollArrow_B_o & "','" & scrollArrow_B_f & "','")
+            arrStr.Append(groupId & "BI','" & beginArrowImage & "','" & beginArrowImageDisabled & "','")
+            arrStr.Append(groupId & "EI','" & endArrowImage & "','" & endArrowImageDisabled & "','")
             arrStr.Append(arrScrollOverCssClass & "','" & arrScrollCssClass & "','" & arrScrollDisabledCssClass & "',")
             arrStr.Append(_menuScrollIncrement & "," & _menuScrollTimeout & ");")
             arrStr.Append("z5uw455C('" & groupId & "AB','" & groupId & "');")
@@ -2419,9 +2412,9 @@ Public Class UltimateMenu
 
         End If
 
-        outStr.Append("<DIV id=" & strGroupId_arrId & " class=" & arrScrollCssClass_Disabled & " style='position:absolute;" & dimStyle & "' ")
-        outStr.Append("onMouseover=""QclOzce8('" & groupId & "','" & scrollArrowType & "')"" ")
-        outStr.Append("onMouseout=""GsBEOsUj('" & strGroupId_arrId & "')"">")
+        outStr.Append("<DIV id=" & arrowDivId & " class=" & arrowCssClass & " style='position:absolute;" & dimStyle & "' ")
+        outStr.Append("onMouseover=""QclOzce8('" & groupId & "','" & scrollDirection & "')"" ")
+        outStr.Append("onMouseout=""GsBEOsUj('" & arrowDivId & "')"">")
 
         outStr.Append("<TABLE width=100% height=100% align=center valign=middle border=0 cellpadding=0 cellspacing=0><TR><TD style='" & dimStyle & "' align=center>")
         outStr.Append("<IMG border=0 id=" & arrowId & " src='" & arrowImage & "'></TD>" & Environment.NewLine)
@@ -2445,7 +2438,7 @@ Public Class UltimateMenu
 
     Private Sub CreateItem(ByVal groupId As String, ByVal itemId As String, ByVal itemNode As XmlNode, ByVal subGroupId As String, ByVal layout As String, ByVal itemCssClass As String, ByVal itemOverCssClass As String, ByVal imageId As String, ByVal image As String, ByVal imageOver As String, ByVal leftIconId As String, ByVal leftIcon As String, ByVal leftIconOver As String, ByVal rightIconId As String, ByVal rightIcon As String, ByVal rightIconOver As String, ByVal subGroupNode As XmlNode, ByVal topLevel As String)
         'GroupId, ItemId, subGroupId, layout, cssClass, Image, ImageOver, ImageId, LeftIcon, LeftIconOver, LeftIconId, rightIcon, rightIconOver as parameters 
-        Dim itemClientCall, itemPostBackValue, offsetSub, targetOffsetSub, offsetX, offsetY, hotKey, itemUrl, target, itemStatus, itemOverClientCall, itemOutClientCall, onClick, strOverTarget, strOutTarget As String
+        Dim itemClientCall, itemPostBackValue, align, openDirection, offsetX, offsetY, hotKey, itemUrl, target, itemStatus, itemOverClientCall, itemOutClientCall, onClick, strOverStatus, strOutStatus As String
 
         Dim layoutSub As String 'to contain the layout for "the sub-parent group" in case of the offsets are not set
         Dim itemHighlightCssClass, itemHighlightOverCssClass As String
@@ -2458,42 +2451,42 @@ Public Class UltimateMenu
             End If
 
             If layoutSub = "horizontal" Then
-                targetOffsetSub = GetGroupProperty("VerticalOpenDirection", subGroupNode).ToLower
-                If targetOffsetSub = "up" Then
-                    targetOffsetSub = "u"
-                ElseIf targetOffsetSub = "down" Then
-                    targetOffsetSub = "d"
+                openDirection = GetGroupProperty("VerticalOpenDirection", subGroupNode).ToLower
+                If openDirection = "up" Then
+                    openDirection = "u"
+                ElseIf openDirection = "down" Then
+                    openDirection = "d"
                 Else
-                    targetOffsetSub = ""
+                    openDirection = ""
                 End If
-                offsetSub = GetGroupProperty("HorizontalAlign", subGroupNode).ToLower
-                If offsetSub = "left" Then
-                    offsetSub = "l"
-                ElseIf offsetSub = "center" Then
-                    offsetSub = "c"
-                ElseIf offsetSub = "right" Then
-                    offsetSub = "r"
+                align = GetGroupProperty("HorizontalAlign", subGroupNode).ToLower
+                If align = "left" Then
+                    align = "l"
+                ElseIf align = "center" Then
+                    align = "c"
+                ElseIf align = "right" Then
+                    align = "r"
                 Else
-                    offsetSub = ""
+                    align = ""
                 End If
             Else 'groupLayout = vertical
-                targetOffsetSub = GetGroupProperty("HorizontalOpenDirection", subGroupNode).ToLower
-                If targetOffsetSub = "left" Then
-                    targetOffsetSub = "l"
-                ElseIf targetOffsetSub = "right" Then
-                    targetOffsetSub = "r"
+                openDirection = GetGroupProperty("HorizontalOpenDirection", subGroupNode).ToLower
+                If openDirection = "left" Then
+                    openDirection = "l"
+                ElseIf openDirection = "right" Then
+                    openDirection = "r"
                 Else
-                    targetOffsetSub = ""
+                    openDirection = ""
                 End If
-                offsetSub = GetGroupProperty("VerticalAlign", subGroupNode).ToLower
-                If offsetSub = "top" Then
-                    offsetSub = "t"
-                ElseIf offsetSub = "middle" Then
-                    offsetSub = "m"
-                ElseIf offsetSub = "bottom" Then
-                    offsetSub = "b"
+                align = GetGroupProperty("VerticalAlign", subGroupNode).ToLower
+                If align = "top" Then
+                    align = "t"
+                ElseIf align = "middle" Then
+                    align = "m"
+                ElseIf align = "bottom" Then
+                    align = "b"
                 Else
-                    offsetSub = ""
+                    align = ""
                 End If
             End If
 
@@ -2560,11 +2553,11 @@ Public Class UltimateMenu
         itemStatus = GetItemProperty("ItemStatus", itemNode)
         If itemStatus <> "" Then
             If BrowserNS Then
-                strOverTarget = "window.status='" & itemStatus & "';return true;"
-                strOutTarget = "window.status='';return true;"
+                strOverStatus = "window.status='" & itemStatus & "';return true;"
+                strOutStatus = "window.status='';return true;"
             Else
-                strOverTarget = "window.status='" & itemStatus & "';"
-                strOutTarget = "window.status='';"
+                strOverStatus = "window.status='" & itemStatus & "';"
+                strOutStatus = "window.status='';"
             End If
         End If
         itemOverClientCall = GetItemProperty("ItemOverClientCall", itemNode)
@@ -2572,22 +2565,22 @@ Public Class UltimateMenu
         hotKey = GetItemProperty("HotKey", itemNode)
 
         arrStr.Append("z5uw455C('" & itemId & "','" & groupId & "','" & itemCssClass & "','" & itemOverCssClass & "','")
-        arrStr.Append(subGroupId & "'," & offsetX & "," & offsetY & ",'" & targetOffsetSub & "','" & offsetSub & "','")
+        arrStr.Append(subGroupId & "'," & offsetX & "," & offsetY & ",'" & openDirection & "','" & align & "','")
         arrStr.Append(rightIconId & "','" & rightIcon & "','" & rightIconOver & "','")
         arrStr.Append(leftIconId & "','" & leftIcon & "','" & leftIconOver & "','")
         arrStr.Append(imageId & "','" & image & "','" & imageOver & "','" & hotKey & "');")
         If topLevel = "true" And Not _menuTargetFrame = "" And Not Page.ID = "BelleviaMenuBuilder" Then
-            outStr.Append("id=" & itemId & " onmouseover=""k8fh789N('" & itemId & "');" & strOverTarget & itemOverClientCall & """ ")
-            outStr.Append("onmouseout=""g72e678J('" & itemId & "');" & strOutTarget & itemOutClientCall & """ ")
+            outStr.Append("id=" & itemId & " onmouseover=""k8fh789N('" & itemId & "');" & strOverStatus & itemOverClientCall & """ ")
+            outStr.Append("onmouseout=""g72e678J('" & itemId & "');" & strOutStatus & itemOutClientCall & """ ")
             outStr.Append(onClick)
         ElseIf _menuTabView = "True" AndAlso topLevel = "true" Then
             outStr.Append("id=" & itemId & " ")
-            If strOverTarget <> "" Then outStr.Append("onmouseover=""" & strOverTarget & itemOverClientCall & """ ")
-            If strOutTarget <> "" Then outStr.Append("onmouseout=""" & strOutTarget & itemOutClientCall & """ ")
+            If strOverStatus <> "" Then outStr.Append("onmouseover=""" & strOverStatus & itemOverClientCall & """ ")
+            If strOutStatus <> "" Then outStr.Append("onmouseout=""" & strOutStatus & itemOutClientCall & """ ")
             outStr.Append(onClick)
         Else
-            outStr.Append("id=" & itemId & " onmouseover=""SeNQBeGv('" & itemId & "');" & strOverTarget & itemOverClientCall & """ ")
-            outStr.Append("onmouseout=""KvFHSvXn('" & itemId & "');" & strOutTarget & itemOutClientCall & """ ")
+            outStr.Append("id=" & itemId & " onmouseover=""SeNQBeGv('" & itemId & "');" & strOverStatus & itemOverClientCall & """ ")
+            outStr.Append("onmouseout=""KvFHSvXn('" & itemId & "');" & strOutStatus & itemOutClientCall & """ ")
             outStr.Append(onClick)
         End If
     End Sub
@@ -2781,15 +2774,15 @@ Public Class UltimateMenu
     End Function
 
     Private Sub FindNavigationPathToHighlight(ByRef menuXml As XmlDocument)
-        Dim groupNode As XmlNode = FindItemNodeById(menuXml, _curPageItemId)
+        Dim node As XmlNode = FindItemNodeById(menuXml, _curPageItemId)
         Dim itemId As String
-        If Not groupNode Is Nothing Then
-            Do While Not groupNode Is Nothing And Not groupNode.ParentNode Is Nothing
+        If Not node Is Nothing Then
+            Do While Not node Is Nothing And Not node.ParentNode Is Nothing
                 'loop until the top level of the menu
-                groupNode = groupNode.ParentNode
-                If groupNode Is Nothing Or groupNode.ParentNode Is Nothing Then Exit Do
-                groupNode = groupNode.ParentNode
-                itemId = GetItemProperty("ID", groupNode)
+                node = node.ParentNode
+                If node Is Nothing Or node.ParentNode Is Nothing Then Exit Do
+                node = node.ParentNode
+                itemId = GetItemProperty("ID", node)
                 If Not itemId = "" Then
                     _navPathAL.Add(itemId)
                 End If
@@ -2924,22 +2917,22 @@ Public Class UltimateMenu
                 FindNavigationPathToHighlight(menuXml)
 
                 Dim e As System.Collections.IEnumerator = _navPathAL.GetEnumerator
-                Dim groupNode As XmlNode
+                Dim itemNode As XmlNode
                 Dim tmpItemId, tmpItemCaption, appliedPathDelimiter, tmpItemURL As String
                 While e.MoveNext
                     tmpItemId = CType(e.Current, String)
-                    groupNode = FindItemNodeById(menuXml, tmpItemId)
+                    itemNode = FindItemNodeById(menuXml, tmpItemId)
 
                     If DisplayItemsAsLinks Then
-                        tmpItemURL = GetItemProperty("URL", groupNode)
+                        tmpItemURL = GetItemProperty("URL", itemNode)
                         If tmpItemURL = "" Then
-                            tmpItemCaption = GetItemProperty("Caption", groupNode)
+                            tmpItemCaption = GetItemProperty("Caption", itemNode)
                         Else
                             tmpItemCaption = "<a href='" & tmpItemURL & "' " & LinkParameters & ">" & _
-                                GetItemProperty("Caption", groupNode) & "</a>"
+                                GetItemProperty("Caption", itemNode) & "</a>"
                         End If
                     Else
-                        tmpItemCaption = GetItemProperty("Caption", groupNode)
+                        tmpItemCaption = GetItemProperty("Caption", itemNode)
                     End If
 
                     appliedPathDelimiter = tmpItemCaption & PathDelimiter
@@ -2948,18 +2941,18 @@ Public Class UltimateMenu
 
                 End While
 
-                groupNode = FindItemNodeById(menuXml, _curPageItemId)
-                If Not groupNode Is Nothing Then
+                itemNode = FindItemNodeById(menuXml, _curPageItemId)
+                If Not itemNode Is Nothing Then
                     If DisplayLastItemAsLink Then
-                        tmpItemURL = GetItemProperty("URL", groupNode)
+                        tmpItemURL = GetItemProperty("URL", itemNode)
                         If tmpItemURL = "" Then
-                            tmpItemCaption = GetItemProperty("Caption", groupNode)
+                            tmpItemCaption = GetItemProperty("Caption", itemNode)
                         Else
                             tmpItemCaption = "<a href='" & tmpItemURL & "' " & LinkParameters & ">" & _
-                                GetItemProperty("Caption", groupNode) & "</a>"
+                                GetItemProperty("Caption", itemNode) & "</a>"
                         End If
                     Else
-                        tmpItemCaption = GetItemProperty("Caption", groupNode)
+                        tmpItemCaption = GetItemProperty("Caption", itemNode)
                     End If
 
                     GetNavigationPath = GetNavigationPath & tmpItemCaption
