@@ -1322,9 +1322,9 @@ Public Class UltimateMenu
             If GroupCssClass = "" Then GroupCssClass = _menuDefaultGroupCssClass
         End If
         Dim itemNode As XmlNode
-        Dim strItems As XmlNodeList
+        Dim itemNodes As XmlNodeList
         Dim i, intItems As Integer
-        Dim imageId, image, itemCssClass, itemOverCssClass, itemEnabled, itemVisible, leftIconId, leftIcon, leftIconOver, rightIconId, rightIcon, rightIconOver, cellStyle, itemType, separatorImage, itemToolTip As String
+        Dim image, itemCssClass, itemOverCssClass, itemEnabled, itemVisible, leftIconId, leftIcon, leftIconOver, rightIconId, rightIcon, rightIconOver, cellStyle, itemType, separatorImage, itemToolTip As String
         Dim separatorWidth, separatorHeight, itemSeparatorCssClass, imageToolTip As String
 
         Dim layout As String = _menuLayout
@@ -1341,11 +1341,11 @@ Public Class UltimateMenu
             outStr.Append("<TR>")
         End If
 
-        strItems = groupNode.ChildNodes
-        intItems = strItems.Count
+        itemNodes = groupNode.ChildNodes
+        intItems = itemNodes.Count
         For i = 0 To intItems - 1 'All the menu items on topmenu
 
-            itemNode = strItems(i)
+            itemNode = itemNodes(i)
             itemId = groupId & "I" & i + 1
 
             itemVisible = GetItemProperty("Visible", itemNode)
@@ -1422,13 +1422,6 @@ Public Class UltimateMenu
 
                     If itemType = "Image" Then
                         image = GetItemProperty("ImagePath", itemNode)
-                        If image = "" Then
-                            imageId = ""
-                        Else
-                            imageId = itemId & "M"
-                        End If
-                    Else
-                        imageId = ""
                     End If
 
                     GetIconProperties(itemNode, groupNode, "Left", leftIcon, leftIconOver, leftIconWidth, leftIconHeight)
@@ -1767,7 +1760,7 @@ Public Class UltimateMenu
         Dim GroupCssClass As String
 
         Dim itemNode As XmlNode
-        Dim strItems As XmlNodeList
+        Dim itemNodes As XmlNodeList
         Dim i, intItems As Integer
         Dim itemId, imageId, image, imageOver, itemCssClass, itemOverCssClass As String
         Dim itemVisible, itemEnabled, itemWidth, itemHeight, itemNowrap As String
@@ -1835,12 +1828,12 @@ Public Class UltimateMenu
             outStr.Append("<TR>")
         End If
 
-        strItems = groupNode.ChildNodes
-        intItems = strItems.Count
+        itemNodes = groupNode.ChildNodes
+        intItems = itemNodes.Count
 
         For i = 0 To intItems - 1 'All the menu items in the group
 
-            itemNode = strItems(i)
+            itemNode = itemNodes(i)
 
             itemId = groupId & "I" & i + 1
             itemVisible = GetItemProperty("Visible", itemNode)
@@ -2160,7 +2153,7 @@ Public Class UltimateMenu
         'recursively call the grandchildren groups
         For i = 0 To intItems - 1 'All the menu items in the group
 
-            itemNode = strItems(i)
+            itemNode = itemNodes(i)
 
             itemVisible = GetItemProperty("Visible", itemNode)
             itemEnabled = GetItemProperty("Enabled", itemNode)
